@@ -1153,9 +1153,9 @@ Public Class OBJTabCtl
 
         Dim c, d, alpha As Integer
         For a = 0 To h - 1
-            departRow = New IntPtr(depart.ToInt32 + a * stride)
+            departRow = New IntPtr(depart.ToInt64 + a * stride)
             For b = 0 To w - 1
-                depart2 = New IntPtr(departRow.ToInt32 + b * coefmx2)
+                depart2 = New IntPtr(departRow.ToInt64 + b * coefmx2)
                 ' Byte 3 is alpha. In memory the pixel order is B, G, R, A, and the writes
                 ' below follow that order.
                 Ashadowlocal = Marshal.ReadByte(depart2, 3)
@@ -1178,8 +1178,8 @@ Public Class OBJTabCtl
                         ' Here d holds the row being touched. It is reused as the column
                         ' offset in the loop below, so depart3 and departShape2 must be
                         ' computed before that loop starts.
-                        depart3 = New IntPtr(depart.ToInt32 + d * stride)
-                        departShape2 = New IntPtr(departShape.ToInt32 + d * stride)
+                        depart3 = New IntPtr(depart.ToInt64 + d * stride)
+                        departShape2 = New IntPtr(departShape.ToInt64 + d * stride)
 
 
                         For d = -coefmx To coefmx
@@ -1193,7 +1193,7 @@ Public Class OBJTabCtl
                                     Continue For
                                 Else
                                     Try
-                                        depart2 = New IntPtr(departShape2.ToInt32() + (b + d) * coefmx2)
+                                        depart2 = New IntPtr(departShape2.ToInt64() + (b + d) * coefmx2)
 
                                         alpha = Marshal.ReadByte(depart2, 3)
 
@@ -1203,7 +1203,7 @@ Public Class OBJTabCtl
                                             Continue For
                                         End If
 
-                                        depart2 = New IntPtr(depart3.ToInt32() + (b + d) * coefmx2)
+                                        depart2 = New IntPtr(depart3.ToInt64() + (b + d) * coefmx2)
 
                                         alpha = Marshal.ReadByte(depart2, 3)
 
