@@ -393,7 +393,7 @@ Public Class OBJTabCtl
                 fio.LoadStringW(strPath)
                 If VBHelpers.IsExternalLink(strPath) Then
                     ' Cas page URL
-                Else
+                ElseIf strPath <> "NULL" Then
                     strPath = m_kernel.FileToAbsolutePath(strPath)
                 End If
 
@@ -585,9 +585,9 @@ Public Class OBJTabCtl
     ''' </summary>
     Public Sub SplitImage(ByVal filename As String, ByVal w As Integer, ByVal h As Integer, ByRef filetop As String, ByRef htop As Integer, ByRef filemiddle As String, ByRef hmiddle As Integer, ByRef filebottom As String, ByRef hbottom As Integer)
         Dim fi As New IO.FileInfo(filename)
-        filetop = fi.DirectoryName & "\" & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length) & "Top" & fi.Extension
-        filemiddle = fi.DirectoryName & "\" & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length) & "Middle" & fi.Extension
-        filebottom = fi.DirectoryName & "\" & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length) & "Bottom" & fi.Extension
+        filetop = fi.DirectoryName & Path.DirectorySeparatorChar & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length) & "Top" & fi.Extension
+        filemiddle = fi.DirectoryName & Path.DirectorySeparatorChar & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length) & "Middle" & fi.Extension
+        filebottom = fi.DirectoryName & Path.DirectorySeparatorChar & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length) & "Bottom" & fi.Extension
 
 
         ' With the defaults (elevation 14, angle 135°), offy = 14 * sin(135°) ≈ 9.9, which
@@ -739,16 +739,16 @@ Public Class OBJTabCtl
         m_kernel.GetCurrentHTMLName(chainetmp)
         chainetmp = chainetmp.ToLower
         fi = New FileInfo(chainetmp)
-        directorypng = fi.DirectoryName & "\images"
+        directorypng = fi.DirectoryName & Path.DirectorySeparatorChar & "images"
         directorypng = directorypng.ToLower
 
         If Directory.Exists(directorypng) = False Then
             Directory.CreateDirectory(directorypng)
         End If
-        chainetmp = directorypng & "\" & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length).ToLower & "_" & m_objectwrp.objectname.ToLower & ".png"
+        chainetmp = directorypng & Path.DirectorySeparatorChar & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length).ToLower & "_" & m_objectwrp.objectname.ToLower & ".png"
         ' The image is written to a temporary name. OptimiseFileCompare returns the path that
         ' the CSS then references.
-        chainepng = directorypng & "\" & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length).ToLower & "_" & m_objectwrp.objectname.ToLower & "tmp.png"
+        chainepng = directorypng & Path.DirectorySeparatorChar & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length).ToLower & "_" & m_objectwrp.objectname.ToLower & "tmp.png"
 
         Dim btm2 As New Bitmap(w, h, Imaging.PixelFormat.Format32bppArgb)
         Dim graf2 As Graphics = Graphics.FromImage(btm2)
@@ -776,14 +776,14 @@ Public Class OBJTabCtl
         m_kernel.GetCurrentHTMLName(chainetmp)
         chainetmp = chainetmp.ToLower
         fi = New FileInfo(chainetmp)
-        directorypng = fi.DirectoryName & "\images"
+        directorypng = fi.DirectoryName & Path.DirectorySeparatorChar & "images"
         directorypng = directorypng.ToLower
 
         If Directory.Exists(directorypng) = False Then
             Directory.CreateDirectory(directorypng)
         End If
-        chainetmp = directorypng & "\" & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length).ToLower & "_" & m_objectwrp.objectname.ToLower & "_hover.png"
-        chainepng = directorypng & "\" & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length).ToLower & "_" & m_objectwrp.objectname.ToLower & "_hovertmp.png"
+        chainetmp = directorypng & Path.DirectorySeparatorChar & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length).ToLower & "_" & m_objectwrp.objectname.ToLower & "_hover.png"
+        chainepng = directorypng & Path.DirectorySeparatorChar & fi.Name.Substring(0, fi.Name.Length - fi.Extension.Length).ToLower & "_" & m_objectwrp.objectname.ToLower & "_hovertmp.png"
 
         btm2 = New Bitmap(w, hheight, Imaging.PixelFormat.Format32bppArgb)
         graf2 = Graphics.FromImage(btm2)
