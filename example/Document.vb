@@ -1,6 +1,6 @@
 ' The example host's document: the object's kind, name and geometry, then the object's own record
 ' (Save/Load), then the number of its pages. And the published page: CSS, HTML body, script call.
-Module Document
+Public Module Document
     ''' <summary>As the editor does when a tab control is dropped on the page.</summary>
     Public Function NewTabCtl(ByVal kernel As CLMKernel) As OBJTabCtl
         Dim tabctl As OBJTabCtl = Managed(kernel, kernel.AddObjectNoDlgDim0("LMTabCtl"))

@@ -934,6 +934,9 @@ Public Class OBJTabCtl
     End Function
 
     Public Overrides Function ExportHTMLLayoutObjectNext(ByVal fio As KernFileIO.KernFileIO, ByVal strFrameEnd As String, ByRef tab As Integer) As Boolean
+        If Me.tabs.Count = 0 Then
+            Return True
+        End If
         fio.WriteString("</div>")
         Return True
 
