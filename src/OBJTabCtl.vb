@@ -633,6 +633,7 @@ Public Class OBJTabCtl
 
         filetop = m_kernel.FileToRelatifPathWeb(filetop)
         filemiddle = m_kernel.FileToRelatifPathWeb(filemiddle)
+        filebottom = m_kernel.FileToRelatifPathWeb(filebottom)
     End Sub
 
     ''' <summary>

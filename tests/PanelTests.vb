@@ -22,15 +22,7 @@ Public Class PanelTests
     <Test>
     Public Sub PanelShowsEveryStoredValueAndIsResetForTheNextObject()
         Dim other As OBJTabCtl = NewTabCtl(kernel)
-        With other
-            .m_ShapeRoundness = 7 : .m_BorderThickness = 2 : .m_LightAngle = 45 : .m_Elevation = 8 : .m_ShadowBlur = 3 : .m_HeaderHeight = 26
-            .m_BorderColor = "ARGB:FF112233" : .m_ShadowColor = "ARGB:40102030"
-            .m_BodyGradientStyle = 2 : .m_BodyGradientColor1 = "ARGB:FF0000FF" : .m_BodyGradientColor2 = "GlobalColor2"
-            .m_HeaderGradientStyle = 1 : .m_HeaderGradientColor1 = "ARGB:FF00FF00" : .m_HeaderGradientColor2 = "GlobalSelect"
-            .m_HoverGradientStyle = 5 : .m_HoverGradientColor1 = "ARGB:FFFF0000" : .m_HoverGradientColor2 = "GlobalColor1"
-            .m_butAlign = 2 : .m_butSizing = 0 : .m_scrolling = "autoh" : .m_fontColor = "ARGB:FF808080"
-            .m_logfont.lfHeight = -16 : .m_logfont.lfWeight = 700 : .m_logfont.lfItalic = 1
-        End With
+        Customise(other)
         Dim panel As TabTabCtl = ShowPanel(tabctl)
         Assert.That(ShowPanel(other), Iz.SameAs(panel))
 

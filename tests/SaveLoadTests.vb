@@ -17,25 +17,12 @@ Public Class SaveLoadTests
     Public Sub SaveAndLoadRoundTripEveryField()
         Dim kernel As New CLMKernel
         Dim saved As OBJTabCtl = NewTabCtl(kernel)
-        With saved
-            .m_ShapeRoundness = 7 : .m_BorderThickness = 2 : .m_LightAngle = 45 : .m_Elevation = 8 : .m_ShadowBlur = 3
-            .m_BorderColor = "ARGB:FF112233" : .m_ShadowColor = "ARGB:40102030"
-            .m_BodyGradientStyle = 2 : .m_BodyGradientColor1 = "ARGB:FF0000FF" : .m_BodyGradientColor2 = "GlobalColor2"
-            .m_HeaderHeight = 26 : .m_HeaderGradientStyle = 1 : .m_HeaderGradientColor1 = "ARGB:FF00FF00" : .m_HeaderGradientColor2 = "GlobalSelect"
-            .m_HoverGradientStyle = 5 : .m_HoverGradientColor1 = "ARGB:FFFF0000" : .m_HoverGradientColor2 = "GlobalColor1"
-            .m_butAlign = 2 : .m_butSizing = 0 : .m_scrolling = "autoh" : .m_fontColor = "ARGB:FF808080"
-            .m_logfont.lfHeight = -16 : .m_logfont.lfWeight = 700 : .m_logfont.lfItalic = 1 : .m_logfont.lfUnderline = 1
-            .m_logfont.lfStrikeOut = 1 : .m_logfont.lfCharSet = 0 : .m_logfont.lfQuality = 2 : .m_logfont.lfFaceName = "DejaVu Sans Mono"
-            CType(.tabs(1), CTab).title = ""
-        End With
+        Customise(saved)
         Dim loaded As OBJTabCtl = NewTabCtl(kernel, False)
         Assert.That(Load(loaded, Record(saved)))
 
-        For Each f As Reflection.FieldInfo In GetType(OBJTabCtl).GetFields().Where(Function(fi) fi.Name.StartsWith("m_") AndAlso (fi.FieldType Is GetType(String) OrElse fi.FieldType Is GetType(Integer)) AndAlso Not fi.Name.StartsWith("m_Body"))
-            Assert.That(f.GetValue(loaded), Iz.EqualTo(f.GetValue(saved)), f.Name)
-        Next
-        Assert.That({loaded.m_BodyGradientStyle, loaded.m_BodyGradientColor1, loaded.m_BodyGradientColor2}, Iz.EqualTo({2, "ARGB:FF0000FF", "GlobalColor2"}))
-        Assert.That(loaded.m_logfont, Iz.EqualTo(saved.m_logfont))
+        AssertSameSettings(loaded, saved)
+        Assert.That(loaded.m_BodyGradientStyle, Iz.EqualTo(2))
         Assert.That(loaded.tabs.Cast(Of CTab).Select(Function(t) t.title), Iz.EqualTo({"Section 1", " ", "Section 3"}))
         Assert.That(loaded.m_ListLoadOlTab.Cast(Of String), Iz.EqualTo({"NULL", "NULL", "NULL"}))
 
