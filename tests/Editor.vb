@@ -29,6 +29,11 @@ Module Editor
         Assert.That(actual.tabs.Cast(Of CTab).Select(Function(t) t.title), Iz.EqualTo(expected.tabs.Cast(Of CTab).Select(Function(t) t.title)))
     End Sub
 
+    ''' <summary>A new folder under the temporary folder (whose path the publishing lowercases).</summary>
+    Public Function TempFolder() As String
+        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "lmtabctl-" & Guid.NewGuid().ToString())).FullName
+    End Function
+
     Public Function Pages(ByVal tabctl As OBJTabCtl) As CLMObject()
         Return tabctl.m_objectwrp.Children.ToArray()
     End Function

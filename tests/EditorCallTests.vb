@@ -27,8 +27,7 @@ Public Class EditorCallTests
 
     <Test>
     Public Sub SplitImageSavesTopMiddleAndBottomStripsBesideTheFile()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "lmtabctl-" & Guid.NewGuid().ToString())
-        Directory.CreateDirectory(folder)
+        Dim folder As String = TempFolder()
         Dim kernel As New CLMKernel With {.CurrentHTMLName = Path.Combine(folder, "page.html")}
         Dim tabctl As OBJTabCtl = NewTabCtl(kernel)
         Dim filetop As String = Nothing, filemiddle As String = Nothing, filebottom As String = Nothing

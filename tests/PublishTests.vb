@@ -4,7 +4,7 @@ Public Class PublishTests
 
     <SetUp>
     Public Sub NewFolder()
-        folder = Path.Combine(Path.GetTempPath(), "lmtabctl-" & Guid.NewGuid().ToString())
+        folder = TempFolder()
     End Sub
 
     <TearDown>

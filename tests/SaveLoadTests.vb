@@ -43,8 +43,7 @@ Public Class SaveLoadTests
 
     <Test>
     Public Sub SavedDocumentReopensWithItsPagesAndNoneBuilt()
-        Dim folder As String = Path.Combine(Path.GetTempPath(), "lmtabctl-" & Guid.NewGuid().ToString())
-        Directory.CreateDirectory(folder)
+        Dim folder As String = TempFolder()
         Dim file As String = Path.Combine(folder, "a.doc")
         Dim saved As OBJTabCtl = NewTabCtl(New CLMKernel)
         saved.m_HeaderHeight = 40
