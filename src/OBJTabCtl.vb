@@ -289,6 +289,7 @@ Public Class OBJTabCtl
 
             If obj Is Nothing Then
                 inActivate = False
+                m_kernel.UndoStart()
                 Return False
             End If
 
@@ -311,6 +312,7 @@ Public Class OBJTabCtl
             Dim obj2 As OBJIFrame = CType(m_kernelmanage.GetManageObjectFromName(m_kernel, strobjname), OBJIFrame)
             If obj2 Is Nothing Then
                 inActivate = False
+                m_kernel.UndoStart()
                 Return False
             End If
             obj2.m_src = strpath
@@ -564,7 +566,9 @@ Public Class OBJTabCtl
             Else
                 graf.DrawString(tab.title, myFont, br, xi + tab.butoffset + tab.titleoffsetx, yi + tab.titleoffsety)
             End If
+            br.Dispose()
         Next
+        myFont.Dispose()
 
     End Sub
 
@@ -680,7 +684,7 @@ Public Class OBJTabCtl
 
             Dim Cssicons As String = ""
 
-            If (m_objectwrp.ChildCount() = 0) Then
+            If (obj.m_objectwrp.ChildCount() = 0) Then
                 strCSSObj = strCSSObj.Replace("}", strAlphaBackground & "}")
                 strCSSObj = strCSSObj & Cssicons
                 obj.BaseExportCSSObject(fio, strCSSObj, strCSSFrame, userid, zindex, visible, x, y, w, h)
@@ -699,7 +703,8 @@ Public Class OBJTabCtl
 
     ''' <summary>
     ''' Writes the CSS for the container, one rule set per tab, and the two background images
-    ''' (body and hover sprite). Export is skipped entirely when there are no tabs.
+    ''' (body and hover sprite). Export is skipped entirely when there are no tabs, and stops with
+    ''' False when an image cannot be saved.
     ''' </summary>
     Public Overrides Function ExportCSSObject(ByVal fio As KernFileIO.KernFileIO, ByVal strCSSObj As String, ByVal strCSSFrame As String, ByVal userid As String, ByVal zindex As Integer, ByVal visible As Boolean, ByVal x As Integer, ByVal y As Integer, ByVal w As Integer, ByVal h As Integer) As Boolean
         If tabs.Count = 0 Then
@@ -757,7 +762,7 @@ Public Class OBJTabCtl
         Try
             btm2.Save(chainepng.ToLower)
         Catch ex As Exception
-
+            Return False
         End Try
 
         Dim chaineong As String = m_vbh.OptimiseFileCompare(m_kernel, chainetmp, chainepng)
@@ -792,6 +797,7 @@ Public Class OBJTabCtl
         Try
             btm2.Save(chainepng.ToLower)
         Catch ex As Exception
+            Return False
         End Try
 
         Dim chaineongHover As String = m_vbh.OptimiseFileCompare(m_kernel, chainetmp, chainepng)
@@ -1255,6 +1261,7 @@ Public Class OBJTabCtl
 
         graph.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         graph.FillPath(br, path)
+        brush.Dispose()
     End Sub
 
     ''' <summary>
@@ -1300,6 +1307,14 @@ Public Class OBJTabCtl
 
         grafdest.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
         grafdest.DrawImage(btmtmp2, 0, 0)
+        grafbtmp.Dispose()
+        grafbtmp2.Dispose()
+        btmtmp.Dispose()
+        btmtmp2.Dispose()
+        brush.Dispose()
+        brushshadow.Dispose()
+        pathtmp.Dispose()
+        mtx.Dispose()
         If thick > 0 Then
             grafdest.FillPath(brushFrame, pathShape)
         End If
@@ -1406,7 +1421,9 @@ Public Class OBJTabCtl
                     End If
                 End If
             Next
+            myFont.Dispose()
         End If
+        grafdest.Dispose()
         Return btmdest
     End Function
 
@@ -1601,6 +1618,12 @@ Public Class OBJTabCtl
         Dim brushFrame As New SolidBrush(shadowcolor)
         Dim btm As Bitmap = BuildObjectPathAndShadow(pathShape, pathInner, pathInnerTrans, wi, hi, offx, offy, col3, p_ShadowBlur, brushFrame, _
         brushInner, True, yObj, p_HeaderHeight, brushHeader, BorderThickness, forweb)
+        pathShape.Dispose()
+        pathInner.Dispose()
+        pathInnerTrans.Dispose()
+        brushInner.Dispose()
+        brushHeader.Dispose()
+        brushFrame.Dispose()
         Return btm
     End Function
 

@@ -457,6 +457,7 @@ Public Class TabTabCtl
     objname = m_kernel.AddObjectNoDlgDim0("LMCanvas")
     m_kernel.GetObjectFromName(objname, obj)
     If obj Is Nothing Then
+      m_kernel.UndoPropertyMarkEnd(False)
       Return
     End If
     'object has been created correctly
