@@ -333,7 +333,9 @@ Public Class OBJTabCtl
 
         m_ListLoadOlTab.Clear()
         inActivate = False
-        ' The first created page becomes the visible one.
+        ' The first created page becomes the visible one. The new pages are all visible, so the
+        ' first is hidden beforehand, as in AddNewTab, for selectTab to hide the others.
+        m_kernel.SetEditVisibleStateToObject(ListTab.Item(1), 0)
         selectTab(ListTab.Item(1))
 
         m_kernel.RaiseEventObjectMoved(-1)

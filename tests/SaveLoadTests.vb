@@ -82,6 +82,8 @@ Public Class SaveLoadTests
         Next
         Assert.That(p(0).w, Iz.EqualTo(tabctl.m_BodyW))
         Assert.That(tabctl.GetCurrentCanvas(), Iz.SameAs(p(0).managed))
+        ' Selected: the first page shown, the others hidden.
+        Assert.That(p.Select(Function(o) o.IsEditVisible()), Iz.EqualTo({True, False}))
         Assert.That(tabctl.m_ListLoadOlTab.Count, Iz.EqualTo(0))
     End Sub
 End Class
