@@ -1,4 +1,4 @@
-''' <summary>Jobs 8 to 11: copy, property bag, split image, and the editor's questions and panes.</summary>
+''' <summary>Copy, property bag, split image, and the editor's questions and panes.</summary>
 Public Class EditorCallTests
     <Test>
     Public Sub CopyFromCopiesEverySettingAndTheTitlesButNoPages()

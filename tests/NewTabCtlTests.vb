@@ -1,4 +1,4 @@
-''' <summary>Jobs 1 and 2: a new tab control, and how the editor draws it.</summary>
+''' <summary>A new tab control, and how the editor draws it.</summary>
 Public Class NewTabCtlTests
     <Test>
     Public Sub NewTabControlHasThreeLockedPagesAndShowsTheFirst()
@@ -23,7 +23,7 @@ Public Class NewTabCtlTests
     End Sub
 End Class
 
-''' <summary>Job 2: Draw and DrawThumbnail, the gradient styles, tab sizing and title alignment.</summary>
+''' <summary>Draw and DrawThumbnail, the gradient styles, tab sizing and title alignment.</summary>
 Public Class RenderingTests
     Private Shared Function Render(ByVal tabctl As OBJTabCtl) As Bitmap
         tabctl.m_bmptabctl = Nothing

@@ -1,4 +1,4 @@
-''' <summary>Jobs 3 and 4: the settings panel, as the editor shows it with ShowTabElement.</summary>
+''' <summary>The settings panel, as the editor shows it with ShowTabElement.</summary>
 Public Class PanelTests
     Private kernel As CLMKernel
     Private tabctl As OBJTabCtl
@@ -99,7 +99,7 @@ Public Class PanelTests
     End Sub
 End Class
 
-''' <summary>Job 4: the pages list of the panel keeps tabs, child pages and list rows paired.</summary>
+''' <summary>The pages list of the panel keeps tabs, child pages and list rows paired.</summary>
 Public Class PagesPanelTests
     Private kernel As CLMKernel
     Private tabctl As OBJTabCtl

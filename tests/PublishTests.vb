@@ -1,4 +1,4 @@
-''' <summary>Job 7: publishing the page with the tab control, as the example host does it.</summary>
+''' <summary>Publishing the page with the tab control, as the example host does it.</summary>
 Public Class PublishTests
     Private folder As String
 

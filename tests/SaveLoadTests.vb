@@ -1,4 +1,4 @@
-''' <summary>Jobs 5 and 6: the object's record, and opening a record that lists page paths.</summary>
+''' <summary>The object's record, and opening a record that lists page paths.</summary>
 Public Class SaveLoadTests
     Private Shared Function Record(ByVal tabctl As OBJTabCtl) As String
         Dim stream As New MemoryStream
