@@ -185,7 +185,7 @@ Public Class OBJTabCtl
     End Sub
 
     Public Overrides Sub Init(ByVal objet As Object)
-        Dim dc, lfh As Integer
+        Dim dc, dpiY As Integer
 
         m_privateobjectwrp = objet
         m_objectwrp.GetKernel(m_kernel)
@@ -199,11 +199,11 @@ Public Class OBJTabCtl
         '------------------ Font Calculation ------------------
         dc = GetDC(0)
         m_logfont.lfWidth = 0
-        lfh = GetDeviceCaps(dc, LOGPIXELSY)
+        dpiY = GetDeviceCaps(dc, LOGPIXELSY)
         ' Default size is 14 pt converted to logical pixels. At 96 dpi, -(14 * 96 / 72) =
         ' -18.67, which the Integer field stores as -19. The negative sign asks for character
         ' height rather than cell height.
-        m_logfont.lfHeight = -((14 * lfh) / 72)
+        m_logfont.lfHeight = -((14 * dpiY) / 72)
         m_logfont.lfEscapement = 0
         m_logfont.lfOrientation = 0
         m_logfont.lfWeight = FW_REGULAR '0x00000190
@@ -522,18 +522,17 @@ Public Class OBJTabCtl
             graf.DrawImage(m_bmptabctl, xi, yi, wi, hi)
         End If
 
-        Dim ra, ga, ba, aa, color1, dpiX As Integer
-        ' As the Calcul calls show, the first output is the opacity. The next three outputs
-        ' are used here as red, green and blue, so the font opacity is ignored.
-        m_kernel.FindColorInPalette(m_fontColor, ra, ga, ba, aa, color1, 0)
+        Dim alpha, red, green, blue, argb, dpiY As Integer
+        ' Only red, green and blue are used, so the font opacity is ignored.
+        m_kernel.FindColorInPalette(m_fontColor, alpha, red, green, blue, argb, 0)
         Dim lfHeight As Double, lfWeight As FontStyle
         Dim myFont As Font
         Dim hDC As IntPtr = GetDC(0)
-        dpiX = GetDeviceCaps(hDC, LOGPIXELSY)
+        dpiY = GetDeviceCaps(hDC, LOGPIXELSY)
         ReleaseDC(0, hDC)
         ' Converts the stored logical height back to a size and trims it down to a half step.
         ' For example, -19 at 96 dpi gives 14.25, trimmed to 14.0.
-        lfHeight = -CDbl(m_logfont.lfHeight * 72) / dpiX
+        lfHeight = -CDbl(m_logfont.lfHeight * 72) / dpiY
         lfHeight -= (lfHeight Mod 0.5)
         lfWeight = FontStyle.Regular
         If m_logfont.lfItalic Then
@@ -562,7 +561,7 @@ Public Class OBJTabCtl
         Dim i As Integer
         For i = 0 To tabs.Count - 1
             tab = tabs.Item(i)
-            Dim br As New SolidBrush(Color.FromArgb(ga, ba, aa))
+            Dim br As New SolidBrush(Color.FromArgb(red, green, blue))
             If i = selectedtab Then
                 graf.DrawString("[" & tab.title & "]", myFont, br, xi + tab.butoffset + tab.titleoffsetx, yi + tab.titleoffsety)
             Else
@@ -834,9 +833,9 @@ Public Class OBJTabCtl
             MyBase.ExportCSSObject(fio, strCSSObj, strCSSFrame, userid, zindex, visible, x, y, w, h)
             fio.WriteString("#" & userid & "Childs {" & GetPaddingCSSString() & "width:" & w - (iPaddingL + iPaddingR) & "px" & ";height:" & h - (iPaddingT + iPaddingB) & "px" & ";background:url('" & chaineong & "');background-repeat:no-repeat;}")
         End If
-        Dim dpiX As Integer
+        Dim dpiY As Integer
         Dim hDC As IntPtr = GetDC(0)
-        dpiX = GetDeviceCaps(hDC, LOGPIXELSY)
+        dpiY = GetDeviceCaps(hDC, LOGPIXELSY)
         ReleaseDC(0, hDC)
         Dim str As String
         If m_logfont.lfWeight = FW_BOLD Then
@@ -846,12 +845,11 @@ Public Class OBJTabCtl
         End If
 
         '--------------------------------------------------------
-        Dim ra, ga, ba, aa, color1 As Integer
-        m_kernel.FindColorInPalette(m_fontColor, ra, ga, ba, aa, color1, 0)
+        Dim alpha, red, green, blue, argb As Integer
+        m_kernel.FindColorInPalette(m_fontColor, alpha, red, green, blue, argb, 0)
         Dim strcolor As String
-        ' Produces RRGGBB from the same three outputs Draw uses as colour. For example, 255,
-        ' 0, 0 gives FF0000.
-        strcolor = ga.ToString("X2") & ba.ToString("X2") & aa.ToString("X2")
+        ' Produces RRGGBB, as Draw ignoring the opacity. For example, 255, 0, 0 gives FF0000.
+        strcolor = red.ToString("X2") & green.ToString("X2") & blue.ToString("X2")
         '-------------------------------------------------------
         For i = 0 To tabs.Count - 1
             Dim tab As CTab = tabs.Item(i)
@@ -868,7 +866,7 @@ Public Class OBJTabCtl
             fio.WriteString(chainetmp2)
             ' Same point conversion as Draw, but the Integer rounds rather than trimming to a
             ' half step. At 96 dpi, -19 gives 14.25, which becomes 14px.
-            Dim fontsize As Integer = -CDbl(m_logfont.lfHeight * 72) / dpiX
+            Dim fontsize As Integer = -CDbl(m_logfont.lfHeight * 72) / dpiY
             chainetmp2 = "#" & userid & "_txt" & i + 1 & " {" & "position:absolute;" & "left:" & tab.titleoffsetx & "px;top:" & tab.titleoffsety & "px;" & "font-weight:" & str & ";" & "font-family:" & m_logfont.lfFaceName & ";" & "font-size:" & fontsize & "px;" & "color:" & "#" & strcolor & ";"
             If m_logfont.lfItalic Then
                 chainetmp2 &= "font-style:italic;"
@@ -1336,13 +1334,13 @@ Public Class OBJTabCtl
         '----------------- Title Calcul -----------------------------
         If tabs.Count > 0 Then
             Dim hDC As IntPtr = GetDC(0)
-            Dim dpiX As Integer
-            dpiX = GetDeviceCaps(hDC, LOGPIXELSY)
+            Dim dpiY As Integer
+            dpiY = GetDeviceCaps(hDC, LOGPIXELSY)
             ReleaseDC(0, hDC)
 
             Dim lfHeight As Double, lfWeight As FontStyle
             Dim myFont As Font
-            lfHeight = -CDbl(m_logfont.lfHeight * 72) / dpiX
+            lfHeight = -CDbl(m_logfont.lfHeight * 72) / dpiY
             lfHeight -= (lfHeight Mod 0.5)
             lfWeight = FontStyle.Regular
             If m_logfont.lfItalic Then
