@@ -390,9 +390,9 @@ Public Class OBJTabCtl
             fio.LoadStringW(chaine2)
             nbtabs = CInt(chaine2)
             For i = 0 To nbtabs - 1
-                Dim txt As New CTab
-                fio.LoadStringW(txt.title)
-                tabs.Add(txt)
+                Dim newtab As New CTab
+                fio.LoadStringW(newtab.title)
+                tabs.Add(newtab)
                 Dim strPath As String = ""
                 fio.LoadStringW(strPath)
                 If VBHelpers.IsExternalLink(strPath) Then
@@ -525,27 +525,27 @@ Public Class OBJTabCtl
         Dim alpha, red, green, blue, argb, dpiY As Integer
         ' Only red, green and blue are used, so the font opacity is ignored.
         m_kernel.FindColorInPalette(m_fontColor, alpha, red, green, blue, argb, 0)
-        Dim lfHeight As Double, lfWeight As FontStyle
+        Dim fontsize As Double, style As FontStyle
         Dim myFont As Font
         Dim hDC As IntPtr = GetDC(0)
         dpiY = GetDeviceCaps(hDC, LOGPIXELSY)
         ReleaseDC(0, hDC)
         ' Converts the stored logical height back to a size and trims it down to a half step.
         ' For example, -19 at 96 dpi gives 14.25, trimmed to 14.0.
-        lfHeight = -CDbl(m_logfont.lfHeight * 72) / dpiY
-        lfHeight -= (lfHeight Mod 0.5)
-        lfWeight = FontStyle.Regular
+        fontsize = -CDbl(m_logfont.lfHeight * 72) / dpiY
+        fontsize -= (fontsize Mod 0.5)
+        style = FontStyle.Regular
         If m_logfont.lfItalic Then
-            lfWeight = lfWeight Or FontStyle.Italic
+            style = style Or FontStyle.Italic
         End If
         If m_logfont.lfUnderline Then
-            lfWeight = lfWeight Or FontStyle.Underline
+            style = style Or FontStyle.Underline
         End If
         ' Only exactly FW_BOLD (700) counts as bold. Other heavy weights render regular.
         If m_logfont.lfWeight = FW_BOLD Then
-            lfWeight = lfWeight Or FontStyle.Bold
+            style = style Or FontStyle.Bold
         End If
-        myFont = New Font(m_logfont.lfFaceName, CSng(lfHeight), lfWeight, GraphicsUnit.Pixel)
+        myFont = New Font(m_logfont.lfFaceName, CSng(fontsize), style, GraphicsUnit.Pixel)
 
         Dim ttotalw As Integer = 0
         Dim tab As CTab
@@ -766,7 +766,7 @@ Public Class OBJTabCtl
             Return False
         End Try
 
-        Dim chaineong As String = m_vbh.OptimiseFileCompare(m_kernel, chainetmp, chainepng)
+        Dim chaineurl As String = m_vbh.OptimiseFileCompare(m_kernel, chainetmp, chainepng)
         chainetmp = ""
         chainepng = ""
         directorypng = ""
@@ -801,7 +801,7 @@ Public Class OBJTabCtl
             Return False
         End Try
 
-        Dim chaineongHover As String = m_vbh.OptimiseFileCompare(m_kernel, chainetmp, chainepng)
+        Dim chaineurlHover As String = m_vbh.OptimiseFileCompare(m_kernel, chainetmp, chainepng)
         '--------------------------------------------------------
         Dim iPaddingL As Integer = 0
         Dim iPaddingT As Integer = 0
@@ -825,13 +825,13 @@ Public Class OBJTabCtl
         If strCSSFrame.Count > 0 Then
         Else
             strCSSObj = strCSSObj.Replace("}", GetPaddingCSSString() & "}")
-            strCSSObj = strCSSObj.Replace("}", "background:url('" & chaineong & "');background-repeat:no-repeat;}")
+            strCSSObj = strCSSObj.Replace("}", "background:url('" & chaineurl & "');background-repeat:no-repeat;}")
             MyBase.ExportCSSObject(fio, strCSSObj, strCSSFrame, userid, zindex, visible, x, y, w, h)
         End If
 
         If strCSSFrame.Count > 0 Then
             MyBase.ExportCSSObject(fio, strCSSObj, strCSSFrame, userid, zindex, visible, x, y, w, h)
-            fio.WriteString("#" & userid & "Childs {" & GetPaddingCSSString() & "width:" & w - (iPaddingL + iPaddingR) & "px" & ";height:" & h - (iPaddingT + iPaddingB) & "px" & ";background:url('" & chaineong & "');background-repeat:no-repeat;}")
+            fio.WriteString("#" & userid & "Childs {" & GetPaddingCSSString() & "width:" & w - (iPaddingL + iPaddingR) & "px" & ";height:" & h - (iPaddingT + iPaddingB) & "px" & ";background:url('" & chaineurl & "');background-repeat:no-repeat;}")
         End If
         Dim dpiY As Integer
         Dim hDC As IntPtr = GetDC(0)
@@ -860,7 +860,7 @@ Public Class OBJTabCtl
             fio.WriteString(chainetmp2)
             ' The active class shifts the hover image left by the tab's offset, so each tab
             ' shows its own slice of the single hover sprite.
-            chainetmp2 = "." & userid & "_tab" & i + 1 & "_active {background:url('" & chaineongHover & "');background-repeat:no-repeat;background-position:" & "-" & tab.butoffset & "px 0px;cursor:pointer;}"
+            chainetmp2 = "." & userid & "_tab" & i + 1 & "_active {background:url('" & chaineurlHover & "');background-repeat:no-repeat;background-position:" & "-" & tab.butoffset & "px 0px;cursor:pointer;}"
             fio.WriteString(chainetmp2)
             chainetmp2 = "." & userid & "_tab" & i + 1 & "_inactive {}"
             fio.WriteString(chainetmp2)
@@ -1064,9 +1064,9 @@ Public Class OBJTabCtl
         tabs.Clear()
         Dim tab As CTab
         For Each tab In buf.tabs
-            Dim txt As New CTab
-            txt.title = tab.title
-            tabs.Add(txt)
+            Dim newtab As New CTab
+            newtab.title = tab.title
+            tabs.Add(newtab)
         Next
         m_butSizing = buf.m_butSizing
         m_butAlign = buf.m_butAlign
@@ -1104,7 +1104,7 @@ Public Class OBJTabCtl
     Sub Blur(ByVal bitmapShape As Bitmap, ByVal bitmapShadow As Bitmap, ByVal valblur As Integer, ByVal Ashadow As Byte, ByVal Rshadow As Byte, ByVal Gshadow As Byte, ByVal Bshadow As Byte)
         Const max_valblur As Integer = 21
         Dim masque(max_valblur, max_valblur) As Byte
-        Dim a, b, w, h, coefmx, coefmx2, stride As Integer
+        Dim a, b, w, h, coefmx, bytesPerPixel, stride As Integer
 
         w = bitmapShadow.Width
         h = bitmapShadow.Height
@@ -1158,14 +1158,14 @@ Public Class OBJTabCtl
         Dim Ashadowlocal As Integer
         Dim depart2 As IntPtr
         Dim departRow As IntPtr
-        coefmx2 = 4
+        bytesPerPixel = 4
 
 
         Dim c, d, alpha As Integer
         For a = 0 To h - 1
             departRow = New IntPtr(depart.ToInt64 + a * stride)
             For b = 0 To w - 1
-                depart2 = New IntPtr(departRow.ToInt64 + b * coefmx2)
+                depart2 = New IntPtr(departRow.ToInt64 + b * bytesPerPixel)
                 ' Byte 3 is alpha. In memory the pixel order is B, G, R, A, and the writes
                 ' below follow that order.
                 Ashadowlocal = Marshal.ReadByte(depart2, 3)
@@ -1203,7 +1203,7 @@ Public Class OBJTabCtl
                                     Continue For
                                 Else
                                     Try
-                                        depart2 = New IntPtr(departShape2.ToInt64() + (b + d) * coefmx2)
+                                        depart2 = New IntPtr(departShape2.ToInt64() + (b + d) * bytesPerPixel)
 
                                         alpha = Marshal.ReadByte(depart2, 3)
 
@@ -1213,7 +1213,7 @@ Public Class OBJTabCtl
                                             Continue For
                                         End If
 
-                                        depart2 = New IntPtr(depart3.ToInt64() + (b + d) * coefmx2)
+                                        depart2 = New IntPtr(depart3.ToInt64() + (b + d) * bytesPerPixel)
 
                                         alpha = Marshal.ReadByte(depart2, 3)
 
@@ -1338,27 +1338,27 @@ Public Class OBJTabCtl
             dpiY = GetDeviceCaps(hDC, LOGPIXELSY)
             ReleaseDC(0, hDC)
 
-            Dim lfHeight As Double, lfWeight As FontStyle
+            Dim fontsize As Double, style As FontStyle
             Dim myFont As Font
-            lfHeight = -CDbl(m_logfont.lfHeight * 72) / dpiY
-            lfHeight -= (lfHeight Mod 0.5)
-            lfWeight = FontStyle.Regular
+            fontsize = -CDbl(m_logfont.lfHeight * 72) / dpiY
+            fontsize -= (fontsize Mod 0.5)
+            style = FontStyle.Regular
             If m_logfont.lfItalic Then
-                lfWeight = lfWeight Or FontStyle.Italic
+                style = style Or FontStyle.Italic
             End If
             If m_logfont.lfUnderline Then
-                lfWeight = lfWeight Or FontStyle.Underline
+                style = style Or FontStyle.Underline
             End If
             If m_logfont.lfWeight = FW_BOLD Then
-                lfWeight = lfWeight Or FontStyle.Bold
+                style = style Or FontStyle.Bold
             End If
             ' If the stored face cannot be created, Arial is used and stored in its place. If
             ' that also fails, myFont stays Nothing.
             Try
-                myFont = New Font(m_logfont.lfFaceName, CSng(lfHeight), lfWeight, GraphicsUnit.Pixel)
+                myFont = New Font(m_logfont.lfFaceName, CSng(fontsize), style, GraphicsUnit.Pixel)
             Catch
                 Try
-                    myFont = New Font("Arial", CSng(lfHeight), lfWeight, GraphicsUnit.Pixel)
+                    myFont = New Font("Arial", CSng(fontsize), style, GraphicsUnit.Pixel)
                     m_logfont.lfFaceName = "Arial"
                 Catch
                 End Try
@@ -1391,26 +1391,26 @@ Public Class OBJTabCtl
                         Case 0
                             tab.butwidth = ww / tabs.Count
                         Case 1
-                            Dim i4 As Double
-                            i4 = ww - ttotalw
-                            tab.butwidth = tab.titlemetrics.Width + i4 / tabs.Count
+                            Dim leftover As Double
+                            leftover = ww - ttotalw
+                            tab.butwidth = tab.titlemetrics.Width + leftover / tabs.Count
                     End Select
                 End If
                 tab.butoffset = x
                 x += tab.butwidth + m_BorderThickness
                 ' The + 0.5 rounds the vertical centring of the title.
                 tab.titleoffsety = m_BorderThickness + ((m_HeaderHeight - tab.titlemetrics.Height)) / 2 + 0.5
-                Dim i2 As Integer
+                Dim inset As Integer
                 ' The left and right insets equal the vertical gap. For example, header 30
                 ' with text 16 high gives an inset of 7.
-                i2 = CInt((m_HeaderHeight - tab.titlemetrics.Height) / 2)
+                inset = CInt((m_HeaderHeight - tab.titlemetrics.Height) / 2)
                 Select Case m_butAlign
                     Case 0
-                        tab.titleoffsetx = i2
+                        tab.titleoffsetx = inset
                     Case 1
                         tab.titleoffsetx = CInt((tab.butwidth - tab.titlemetrics.Width) / 2 + 0.5)
                     Case 2
-                        tab.titleoffsetx = tab.butwidth - i2 - tab.titlemetrics.Width
+                        tab.titleoffsetx = tab.butwidth - inset - tab.titlemetrics.Width
                 End Select
                 If m_BorderThickness > 0 Then
                     If Not (tab Is tabs.Item(tabs.Count - 1)) Then
@@ -1458,36 +1458,36 @@ Public Class OBJTabCtl
     ''' diagonal from bottom-left to top-right, 5 radial. Any other value returns Nothing.
     ''' </summary>
     Private Function GetBrush(ByVal GradientStyle As Integer, ByVal col1 As Color, ByVal col2 As Color, ByVal frx As Integer, ByVal fry As Integer, ByVal frw As Integer, ByVal frh As Integer) As Brush
-        Dim btrush As Brush = Nothing
+        Dim brush As Brush = Nothing
         Select Case GradientStyle
             Case 0
-                btrush = New SolidBrush(col1)
+                brush = New SolidBrush(col1)
 
             Case 1
                 Dim linbg As LinearGradientBrush
                 linbg = New LinearGradientBrush(New Point(frx, fry), New Point(frx + frw, fry), col1, col2)
                 linbg.GammaCorrection = True
-                btrush = linbg
+                brush = linbg
 
 
             Case 2
                 Dim linbg As LinearGradientBrush
                 linbg = New LinearGradientBrush(New Point(frx, fry), New Point(frx, fry + frh), col1, col2)
                 linbg.GammaCorrection = True
-                btrush = linbg
+                brush = linbg
 
             Case 3
                 Dim linbg As LinearGradientBrush
                 linbg = New LinearGradientBrush(New Point(frx, fry), New Point(frx + frw, fry + frh), col1, col2)
                 linbg.GammaCorrection = True
-                btrush = linbg
+                brush = linbg
 
             Case 4
                 Dim linbg As LinearGradientBrush
 
                 linbg = New LinearGradientBrush(New Point(frx, fry + frh), New Point(frx + frw, fry), col1, col2)
                 linbg.GammaCorrection = True
-                btrush = linbg
+                brush = linbg
 
 
             Case 5
@@ -1511,10 +1511,10 @@ Public Class OBJTabCtl
                 cp.Y = Int(frh / 2 - recy)
                 pgbrush.TranslateTransform(cp.X, cp.Y)
 
-                btrush = pgbrush
+                brush = pgbrush
 
         End Select
-        Return btrush
+        Return brush
     End Function
 
     ''' <summary>

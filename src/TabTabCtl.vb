@@ -418,7 +418,7 @@ Public Class TabTabCtl
   ''' </summary>
   Private Sub refreshLbxSelectTab()
     ListBox1.Items.Clear()
-    Dim ibutah As Integer = -1
+    Dim selecti As Integer = -1
     Dim childs As String()
     m_objwrp.GetChildsName(childs)
     For i As Integer = 0 To childs.Length - 1
@@ -428,12 +428,12 @@ Public Class TabTabCtl
       Dim child As LMHypKernelWrp11.CLMObject
       m_kernel.GetObjectFromName(name, child)
       If child.IsEditVisible Then
-        ibutah = i
+        selecti = i
       End If
     Next
     ' This assignment raises ListBox1_SelectedIndexChanged. Once init is done, that handler
     ' selects the tab and raises an object-moved event.
-    ListBox1.SelectedIndex = ibutah
+    ListBox1.SelectedIndex = selecti
     ' The remove, up and down buttons need at least two tabs, so the last remaining tab can never
     ' be removed here.
     Me.butRemove.Enabled = ListBox1.Items.Count > 1
