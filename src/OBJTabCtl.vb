@@ -308,7 +308,6 @@ Public Class OBJTabCtl
         ' for the same path.
         For Each strpath In m_ListLoadOlTab
             strobjname = m_kernel.AddObjectNoDlgDim0("LMIFRAME")
-            Dim m_kernelmanage As New KernManage.CKernelManage
             Dim obj2 As OBJIFrame = CType(m_kernelmanage.GetManageObjectFromName(m_kernel, strobjname), OBJIFrame)
             If obj2 Is Nothing Then
                 inActivate = False
@@ -722,8 +721,6 @@ Public Class OBJTabCtl
         Dim fi As FileInfo
 
         Dim tmpcanvas As OBJCanvas
-        tmpcanvas = Nothing
-
 
         Dim childNames() As String
         m_objectwrp.GetChildsName(childNames)
@@ -1647,9 +1644,7 @@ Public Class OBJTabCtl
             End If
             Me.m_objectwrp.AddChild(chainetmp)
             obj.Lock = True
-            Dim tmpcanvas As OBJCanvas
-            tmpcanvas = Nothing
-            tmpcanvas = Me.m_kernelmanage.GetManageObjectFromName(Me.m_kernel, chainetmp)
+            Dim tmpcanvas As OBJCanvas = Me.m_kernelmanage.GetManageObjectFromName(Me.m_kernel, chainetmp)
             tmpcanvas.m_BackgroundColor1 = "ARGB:00FFFFFF"
             Dim tab As New CTab
             tab.title = m_ResMan.GetString("RES_SECTION") & " " & (i + 1).ToString
@@ -1717,10 +1712,6 @@ Public Class OBJTabCtl
     End Function
 
     Private Sub maximizeChildren()
-        Dim mHeaderHeight As Integer = m_HeaderHeight
-        Dim mBodyY As Integer = m_BodyY
-        Dim mBodyH As Integer = m_BodyH
-        Dim mBodyX As Integer = m_BodyX, mBodyW As Integer = m_BodyW
         Dim childNames() As String
         m_objectwrp.GetChildsName(childNames)
         Dim i As Integer
@@ -1735,8 +1726,8 @@ Public Class OBJTabCtl
             If (lObject Is Nothing) Then Continue For
             ' Only children that differ are resized, so unchanged pages do not trigger a size
             ' change.
-            If ((Not lObject.x = mBodyX) Or (Not lObject.y = mBodyY) Or (Not lObject.w = mBodyW) Or (Not lObject.h = mBodyH)) Then
-                lObject.SetXYWH(mBodyX, mBodyY, mBodyW, mBodyH, True)
+            If ((Not lObject.x = m_BodyX) Or (Not lObject.y = m_BodyY) Or (Not lObject.w = m_BodyW) Or (Not lObject.h = m_BodyH)) Then
+                lObject.SetXYWH(m_BodyX, m_BodyY, m_BodyW, m_BodyH, True)
                 m_kernel.ReflectSizeChange(strChildName)
             End If
         Next
@@ -1749,17 +1740,10 @@ Public Class OBJTabCtl
         m_objectwrp.GetChildsName(childNames)
         Dim i As Integer
         For i = 0 To childNames.Length - 1
-            Dim strChildName As String = childNames(i)
-            Dim lObject As LMHypKernelWrp11.CLMObject
-
-            Dim objObj As Object = lObject
-            m_kernel.GetObjectFromName(strChildName, objObj)
-            lObject = objObj
-
             mcanvas = m_kernelmanage.GetManageObjectFromName(m_kernel, childNames(i))
             ' Titles are matched by position. tabs must have at least as many entries as there
             ' are children, or this throws.
-            mcanvas.m_Title = CType(tabs(i), Object).Title
+            mcanvas.m_Title = tabs(i).title
         Next
 
     End Sub
@@ -1817,10 +1801,7 @@ Public Class OBJTabCtl
 
         If (SelectedTab = "") Then Return Nothing
 
-        Dim newObj As CLMManageObject = Nothing
-        newObj = m_kernelmanage.GetManageObjectFromName(m_kernel, SelectedTab)
-
-        Return newObj
+        Return m_kernelmanage.GetManageObjectFromName(m_kernel, SelectedTab)
     End Function
 
     Protected Overrides Sub ApplyPropertyBagToObject(ByRef jsonDataContent As LitJson.JsonData)

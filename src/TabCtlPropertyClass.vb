@@ -17,7 +17,7 @@ Public Class TabCtlPropertyClass
     Public Sub New(ByVal objet As CLMObject, ByVal manobjet As CLMManageObject)
         MyBase.SetObjectBase(objet)
         ' DirectCast throws InvalidCastException unless manobjet is an OBJTabCtl or Nothing.
-        m_tabctl = DirectCast(CObj(manobjet), OBJTabCtl)
+        m_tabctl = DirectCast(manobjet, OBJTabCtl)
     End Sub
 
 End Class

@@ -151,7 +151,7 @@ Public Class TabTabCtl
     Dim PixelHeight As Integer
     ' Index 90 asks GDI for the screen's vertical pixels per inch. The screen DC is released at
     ' once because only this one value is needed.
-    Dim hDC As IntPtr = CType(GetDC(New IntPtr(0)), IntPtr)
+    Dim hDC As IntPtr = GetDC(New IntPtr(0))
     PixelHeight = GetDeviceCaps(hDC, LOGPIXELSY)
     ReleaseDC(New IntPtr(0), hDC)
     ' A negative lfHeight holds the character height in pixels. Points are pixels times 72 divided
@@ -465,7 +465,6 @@ Public Class TabTabCtl
     m_objwrp.AddChild(objname)
     title = ResMan.GetString("RES_SECTION")
 
-    canvas = Nothing
     canvas = CType(m_kernelmanage.GetManageObjectFromName(m_kernel, objname), LMCanvas.OBJCanvas)
     ' Alpha 00 makes the new canvas background fully transparent.
     canvas.m_BackgroundColor1 = "ARGB:00FFFFFF"
@@ -647,7 +646,7 @@ Public Class TabTabCtl
   Private Sub cboFontSize_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboFontSize.SelectedIndexChanged
     If Not m_blnInitDone Then Return
     Dim PixelHeight As Integer
-    Dim hDC As IntPtr = CType(GetDC(New IntPtr(0)), IntPtr)
+    Dim hDC As IntPtr = GetDC(New IntPtr(0))
     PixelHeight = GetDeviceCaps(hDC, LOGPIXELSY)
     ReleaseDC(New IntPtr(0), hDC)
 
@@ -732,8 +731,7 @@ Public Class TabTabCtl
       Dim objname As String = m_tabctl.getSelectedTabName()
       Dim title As String = txtTitle.Text
 
-      Dim canvas As LMCanvas.OBJCanvas = Nothing
-      canvas = CType(m_kernelmanage.GetManageObjectFromName(m_kernel, objname), LMCanvas.OBJCanvas)
+      Dim canvas As LMCanvas.OBJCanvas = CType(m_kernelmanage.GetManageObjectFromName(m_kernel, objname), LMCanvas.OBJCanvas)
 
       ' The canvas title, the tabs entry and the list row are updated together so that all three
       ' agree.
