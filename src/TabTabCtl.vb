@@ -172,15 +172,15 @@ Public Class TabTabCtl
     ' These codes map to the same indices used in ComboSrolling_SelectedIndexChanged, and both
     ' lists must stay in the same order. An unknown code shows as index 1, "no".
     Select Case m_tabctl.m_scrolling
-      Case "yes"
+      Case OBJTabCtl.settingYes
         ComboSrolling.SelectedIndex = 0
-      Case "no"
+      Case OBJTabCtl.settingNo
         ComboSrolling.SelectedIndex = 1
-      Case "autoh"
+      Case OBJTabCtl.settingAutoH
         ComboSrolling.SelectedIndex = 2
-      Case "autov"
+      Case OBJTabCtl.settingAutoV
         ComboSrolling.SelectedIndex = 3
-      Case "autob"
+      Case OBJTabCtl.settingAutoB
         ComboSrolling.SelectedIndex = 4
       Case Else
         ComboSrolling.SelectedIndex = 1
@@ -578,15 +578,15 @@ Public Class TabTabCtl
     ' This index order must match the Select in FillTabCtlTab.
     Select Case ComboSrolling.SelectedIndex
       Case 0
-        m_tabctl.m_scrolling = "yes"
+        m_tabctl.m_scrolling = OBJTabCtl.settingYes
       Case 1
-        m_tabctl.m_scrolling = "no"
+        m_tabctl.m_scrolling = OBJTabCtl.settingNo
       Case 2
-        m_tabctl.m_scrolling = "autoh"
+        m_tabctl.m_scrolling = OBJTabCtl.settingAutoH
       Case 3
-        m_tabctl.m_scrolling = "autov"
+        m_tabctl.m_scrolling = OBJTabCtl.settingAutoV
       Case 4
-        m_tabctl.m_scrolling = "autob"
+        m_tabctl.m_scrolling = OBJTabCtl.settingAutoB
     End Select
     UpdatePreview()
   End Sub
