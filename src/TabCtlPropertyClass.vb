@@ -12,7 +12,7 @@ Public Class TabCtlPropertyClass
     ''' Upper bound 5 gives six slots, indexes 0 through 5.
     ''' </summary>
     Public m_ResGradientStyle(5) As String
-    Public m_ResMan As New ResourceManager("LMtabctl.strings", MyBase.GetType().Assembly)
+    Public m_ResMan As New ResourceManager("LMTabCtl.strings", MyBase.GetType().Assembly)
 
     Public Sub New(ByVal objet As CLMObject, ByVal manobjet As CLMManageObject)
         MyBase.SetObjectBase(objet)
