@@ -293,10 +293,10 @@ Public Class OBJTabCtl
                 Return False
             End If
 
-            ListTab.Add(strobjname,  ,  ,  )
+            ListTab.Add(strobjname)
             m_objectwrp.AddChild(strobjname)
             obj.Lock = True
-            ListTabData.Add(obj,  ,  ,  )
+            ListTabData.Add(obj)
         Next
 
         ' Must run between the two passes. maximizeChildren inside it gives the new canvases
@@ -402,7 +402,7 @@ Public Class OBJTabCtl
 
                 ' One queue entry per tab, whatever the path is. OnActivated uses the queue to
                 ' build the pages.
-                m_ListLoadOlTab.Add(strPath,  ,  ,  )
+                m_ListLoadOlTab.Add(strPath)
             Next
 
 
@@ -546,13 +546,11 @@ Public Class OBJTabCtl
         End If
         myFont = New Font(m_logfont.lfFaceName, CSng(fontsize), style, GraphicsUnit.Pixel)
 
-        Dim ttotalw As Integer = 0
         Dim tab As CTab
         For Each tab In tabs
             ' Title widths are measured again here. The offsets used below still come from the
             ' last bitmap build.
             tab.CalcTitleWidth(graf, myFont)
-            ttotalw += tab.titlemetrics.Width
         Next
 
         Dim selectedtab As Integer = getSelectedTabIndex()
@@ -1548,16 +1546,16 @@ Public Class OBJTabCtl
         wShape = Int(wShape - (p_ShadowBlur / 2 + 0.5))
         hShape = Int(hShape - (p_ShadowBlur / 2 + 0.5))
         '---------------------------------------------------------------------
-        Dim alpha, rouge, vert, bleu, alpha2 As Integer
-        Dim shadowcolor As Color
+        Dim alpha, rouge, vert, bleu, argb As Integer
+        Dim bordercolor As Color
         Dim BorderThickness As Integer
         Dim dtmp As Double
 
-        m_kernel.FindColorInPalette(p_BorderColor, dtmp, rouge, vert, bleu, alpha2, -1)
+        m_kernel.FindColorInPalette(p_BorderColor, dtmp, rouge, vert, bleu, argb, -1)
         ' dtmp is scaled by 255 into the alpha byte, so it is treated as a fraction of full
         ' opacity.
         alpha = dtmp * 255
-        shadowcolor = Color.FromArgb(alpha, rouge, vert, bleu)
+        bordercolor = Color.FromArgb(alpha, rouge, vert, bleu)
         BorderThickness = p_BorderThickness
         ' A fully transparent border colour counts as no border, so the body fills the whole
         ' shape.
@@ -1587,18 +1585,18 @@ Public Class OBJTabCtl
         AddRoundRect(pathInner, xObj, yObj, wObj, hObj, p_ShapeRoundness)
         AddRoundRect(pathInnerTrans, xObj + 1, yObj + 1, wObj - 2, hObj - 2, p_ShapeRoundness)
         Dim col1 As Color, col2 As Color
-        m_kernel.FindColorInPalette(p_BodyGradientColor1, dtmp, rouge, vert, bleu, alpha2, -1)
+        m_kernel.FindColorInPalette(p_BodyGradientColor1, dtmp, rouge, vert, bleu, argb, -1)
         alpha = dtmp * 255
         col1 = Color.FromArgb(alpha, rouge, vert, bleu)
-        m_kernel.FindColorInPalette(p_BodyGradientColor2, dtmp, rouge, vert, bleu, alpha2, -1)
+        m_kernel.FindColorInPalette(p_BodyGradientColor2, dtmp, rouge, vert, bleu, argb, -1)
         alpha = dtmp * 255
         col2 = Color.FromArgb(alpha, rouge, vert, bleu)
 
         Dim fcol1 As Color, fcol2 As Color
-        m_kernel.FindColorInPalette(p_HeaderGradientColor1, dtmp, rouge, vert, bleu, alpha2, -1)
+        m_kernel.FindColorInPalette(p_HeaderGradientColor1, dtmp, rouge, vert, bleu, argb, -1)
         alpha = dtmp * 255
         fcol1 = Color.FromArgb(alpha, rouge, vert, bleu)
-        m_kernel.FindColorInPalette(p_HeaderGradientColor2, dtmp, rouge, vert, bleu, alpha2, -1)
+        m_kernel.FindColorInPalette(p_HeaderGradientColor2, dtmp, rouge, vert, bleu, argb, -1)
         alpha = dtmp * 255
         fcol2 = Color.FromArgb(alpha, rouge, vert, bleu)
 
@@ -1609,10 +1607,10 @@ Public Class OBJTabCtl
         Dim brushHeader As Brush = GetBrush(p_HeaderGradientStyle, fcol1, fcol2, xObj, yObj, wObj + 1, p_HeaderHeight + 1)
 
         Dim col3 As Color
-        m_kernel.FindColorInPalette(p_ShadowColor, dtmp, rouge, vert, bleu, alpha2, -1)
+        m_kernel.FindColorInPalette(p_ShadowColor, dtmp, rouge, vert, bleu, argb, -1)
         alpha = dtmp * 255
         col3 = Color.FromArgb(alpha, rouge, vert, bleu)
-        Dim brushFrame As New SolidBrush(shadowcolor)
+        Dim brushFrame As New SolidBrush(bordercolor)
         Dim btm As Bitmap = BuildObjectPathAndShadow(pathShape, pathInner, pathInnerTrans, wi, hi, offx, offy, col3, p_ShadowBlur, brushFrame, _
         brushInner, True, yObj, p_HeaderHeight, brushHeader, BorderThickness, forweb)
         pathShape.Dispose()
