@@ -148,15 +148,15 @@ Public Class TabTabCtl
     End Select
     cboFontFace.Text = m_tabctl.m_logfont.lfFaceName
 
-    Dim PixelHeight As Integer
+    Dim dpiY As Integer
     ' Index 90 asks GDI for the screen's vertical pixels per inch. The screen DC is released at
     ' once because only this one value is needed.
     Dim hDC As IntPtr = GetDC(New IntPtr(0))
-    PixelHeight = GetDeviceCaps(hDC, LOGPIXELSY)
+    dpiY = GetDeviceCaps(hDC, LOGPIXELSY)
     ReleaseDC(New IntPtr(0), hDC)
     ' A negative lfHeight holds the character height in pixels. Points are pixels times 72 divided
     ' by the vertical DPI. For example, lfHeight -17 at 96 DPI gives 12.75.
-    Dim newPointSize As Double = -((m_tabctl.m_logfont.lfHeight * 72) / PixelHeight)
+    Dim newPointSize As Double = -((m_tabctl.m_logfont.lfHeight * 72) / dpiY)
     ' Rounds down to a half point, so 12.75 shows as 12.5. Repeated opening does not drift,
     ' because the stored lfHeight is rewritten only when the size list changes.
     newPointSize -= newPointSize Mod 0.5
@@ -645,16 +645,16 @@ Public Class TabTabCtl
 
   Private Sub cboFontSize_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cboFontSize.SelectedIndexChanged
     If Not m_blnInitDone Then Return
-    Dim PixelHeight As Integer
+    Dim dpiY As Integer
     Dim hDC As IntPtr = GetDC(New IntPtr(0))
-    PixelHeight = GetDeviceCaps(hDC, LOGPIXELSY)
+    dpiY = GetDeviceCaps(hDC, LOGPIXELSY)
     ReleaseDC(New IntPtr(0), hDC)
 
     m_kernel.PushUndoModifyObject(m_objwrp, False)
     ' This is the inverse of the conversion in FillTabCtlTab. For example, 12 pt at 96 DPI gives
     ' -16, and the negative sign asks for character height rather than cell height. CInt rounds to
     ' the nearest whole pixel. The text must parse as a number.
-    m_tabctl.m_logfont.lfHeight = CInt(-(CDbl(cboFontSize.Text) * PixelHeight / 72))
+    m_tabctl.m_logfont.lfHeight = CInt(-(CDbl(cboFontSize.Text) * dpiY / 72))
     UpdatePreview()
   End Sub
 
